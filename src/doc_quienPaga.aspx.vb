@@ -213,9 +213,9 @@ Partial Class forms_doc_quienPaga
             Else
                 s_cargarItemsTotal()
                 rbl_totales.SelectedIndex = 1
-                Me.s_visibleSalariominimo(True)
                 grd_porcentaje.DataSource = m_dtt_items
                 grd_porcentaje.DataBind()
+                Me.s_visibleSalariominimo(True)
             End If
             s_inhabilitarCategorias()
         End If
@@ -731,11 +731,11 @@ Partial Class forms_doc_quienPaga
                     obj_doc = New doc_itemDocumento(CInt(lbl_id.Text), 0)
 
                     Dim txt As TextBox = CType(row.FindControl("txt_proveedor" & p_str), TextBox)
-                    obj_doc.a_dbl_porcentajeDistribuidor = txt.Text()
+                    obj_doc.a_dbl_porcentajeDistribuidor = txt.Text() * IIf(p_str = "", 1, 100 / dbl_total)
                     txt = CType(row.FindControl("txt_otro" & p_str), TextBox)
-                    obj_doc.a_dbl_porcentajeFabricante = txt.Text()
+                    obj_doc.a_dbl_porcentajeFabricante = txt.Text() * IIf(p_str = "", 1, 100 / dbl_total)
                     txt = CType(row.FindControl("txt_cliente" & p_str), TextBox)
-                    obj_doc.a_dbl_porcentajeCliente = txt.Text()
+                    obj_doc.a_dbl_porcentajeCliente = txt.Text() * IIf(p_str = "", 1, 100 / dbl_total)
                     strError &= obj_doc.f_strActualizar(Nothing)
                     s_actualizarHijos(obj_doc)
                 End If

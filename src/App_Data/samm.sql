@@ -22,7 +22,7 @@ insert into doc_estadoTipoDocumento values (1, 'En ejecución', '33CC66'), (2, '
 insert into doc_motivoestado values (1, 'Garantía de fábrica');
 insert into ter_tercero values (1, 'Transportes del Valle S.A.'), (2, 'Lucía Gómez');
 insert into cat_catalogo values (1, 'Revisión de frenos', 1), (2, 'Cambio de aceite', 1), (3, 'Pastillas de freno', 0), (4, 'Filtro de aceite', 0);
-insert into doc_centroCosto values (1, 'Taller', 1), (2, 'Administración', 1), (3, 'Ventas', 1), (4, 'Bodega', 0);
+insert into doc_centroCosto values (1, 'Taller', 1), (2, 'Administración', 1), (3, 'Ventas', 1), (4, 'Bodega', 0), (5, 'Flota', 1);
 insert into doc_flujodocumento values (1, 1, 1, 1, 1, 3), (2, 1, 1, 2, 0, 0);
 insert into doc_documento values
   (1, 'Mantenimiento de frenos y aceite', 'OT', 101, 1, 1, 1, 1, 1),
@@ -31,13 +31,15 @@ insert into doc_documento values
 insert into [doc_documento.ot] values (1, 0, 0, 0, 0), (2, 50, 30, 20, 0), (3, 0, 0, 0, 0);
 insert into [doc_documento.ot_centroCosto] values (1, 1, 1, 'Taller', 60, 1), (2, 1, 2, 'Administración', 40, 1), (3, 1, 3, 'Ventas', 0, 0);
 insert into doc_itemDocumento values
-  (1, 'Mano de obra', 0, 0, 0, 0, 250000, 300000, 0, 1),
-  (2, 'Revisión de frenos', 1, 0, 0, 0, 100000, 120000, 1, 1),
-  (3, 'Cambio de aceite', 1, 0, 0, 0, 150000, 180000, 2, 1),
-  (4, 'Repuestos', 0, 0, 0, 0, 200000, 260000, 0, 1),
-  (5, 'Pastillas de freno', 4, 0, 0, 0, 120000, 160000, 3, 1),
-  (6, 'Filtro de aceite', 4, 0, 0, 0, 80000, 100000, 4, 1),
-  (7, 'Revisión de frenos', 0, 0, 0, 0, 90000, 110000, 1, 1),
-  (8, 'Pastillas de freno', 0, 0, 0, 0, 120000, 160000, 3, 2),
-  (9, 'Cambio de aceite', 0, 0, 0, 0, 150000, 180000, 2, 2),
-  (10, 'Filtro de aceite', 0, 0, 0, 0, 80000, 100000, 4, 3);
+  (1, 'Mano de obra', 0, 100, 0, 0, 250000, 300000, 0, 1),
+  (2, 'Revisión de frenos', 1, 100, 0, 0, 100000, 120000, 1, 1),
+  (3, 'Cambio de aceite', 1, 100, 0, 0, 150000, 180000, 2, 1),
+  (4, 'Repuestos', 0, 100, 0, 0, 200000, 260000, 0, 1),
+  (5, 'Pastillas de freno', 4, 100, 0, 0, 120000, 160000, 3, 1),
+  (6, 'Filtro de aceite', 4, 100, 0, 0, 80000, 100000, 4, 1),
+  (7, 'Revisión de frenos', 0, 100, 0, 0, 90000, 110000, 1, 1),
+  (8, 'Repuestos', 0, 100, 0, 0, 200000, 260000, 0, 2),
+  (9, 'Pastillas de freno', 8, 100, 0, 0, 120000, 160000, 3, 2),
+  (10, 'Filtro de aceite', 8, 100, 0, 0, 80000, 100000, 4, 2),
+  (11, 'Cambio de aceite', 0, 100, 0, 0, 150000, 180000, 2, 2),
+  (12, 'Filtro de aceite', 0, 100, 0, 0, 80000, 100000, 4, 3);
