@@ -309,8 +309,8 @@ Partial Class forms_doc_quienPaga
             td.Controls.Add(New LiteralControl("<tr>"))
             td.Controls.Add(New LiteralControl("<td style='width:100%;background-color:#" & obj_estadoTD.a_str_color & "'>"))
 
-            td.Controls.Add(New LiteralControl("</td>"))
             td.Controls.Add(New LiteralControl("<img alt='' src='../../images/interfaz/spacer.gif' style='height:10px'/>"))
+            td.Controls.Add(New LiteralControl("</td>"))
             td.Controls.Add(New LiteralControl("</tr>"))
             td.Controls.Add(New LiteralControl("</table>"))
         End If

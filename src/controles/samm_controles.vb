@@ -23,6 +23,7 @@ Namespace Global.samm_controles
             For Each str_tab As String In a_str_parametrosLink.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
                 Dim strV_tab() As String = str_tab.Split(","c)
                 Controls.Add(New HyperLink With {.Text = strV_tab(0), .NavigateUrl = "doc_" & strV_tab(0) & ".aspx?" & strV_tab(1), .CssClass = "tab"})
+                Controls.Add(New LiteralControl(" | "))
             Next
         End Sub
 
@@ -41,6 +42,13 @@ Namespace Global.samm_controles
         Public Property a_int_id As Integer
         Public Property a_str_tabla As String
         Public Property a_str_textoHtml As String
+            Get
+                Return ViewState("a_str_textoHtml")
+            End Get
+            Set(ByVal value As String)
+                ViewState("a_str_textoHtml") = value
+            End Set
+        End Property
 
         ''' <summary>
         ''' El panel se muestra solo cuando tiene un registro elegido.
