@@ -18,6 +18,7 @@ events {}
 http {
   include /etc/nginx/mime.types;
   access_log off;
+  client_body_buffer_size 1m;
   client_body_temp_path $run; proxy_temp_path $run; fastcgi_temp_path $run; uwsgi_temp_path $run; scgi_temp_path $run;
   server {
     listen 127.0.0.1:$PORT;
