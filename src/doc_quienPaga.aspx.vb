@@ -648,7 +648,7 @@ Partial Class forms_doc_quienPaga
             strError &= obj_doc.f_strActualizar(Nothing)
         Next
         If Not strError = "" Then
-
+            lbl_mensajeCentro.Text = strError
         End If
     End Sub
 
@@ -706,15 +706,15 @@ Partial Class forms_doc_quienPaga
                 obj_doc.a_dbl_porcentajeCliente = txt.Text()
             Else
                 txt = CType(row.FindControl("txt_proveedor" & p_str), TextBox)
-                obj_doc.a_dbl_porcentajeDistribuidor = txt.Text() * 100 / dbl_total
+                obj_doc.a_dbl_porcentajeDistribuidor = IIf(dbl_total = 0, obj_doc.a_dbl_porcentajeDistribuidor, txt.Text() * 100 / dbl_total)
                 txt = CType(row.FindControl("txt_otro" & p_str), TextBox)
-                obj_doc.a_dbl_porcentajeFabricante = txt.Text() * 100 / dbl_total
+                obj_doc.a_dbl_porcentajeFabricante = IIf(dbl_total = 0, obj_doc.a_dbl_porcentajeFabricante, txt.Text() * 100 / dbl_total)
                 txt = CType(row.FindControl("txt_cliente" & p_str), TextBox)
-                obj_doc.a_dbl_porcentajeCliente = txt.Text() * 100 / dbl_total
+                obj_doc.a_dbl_porcentajeCliente = IIf(dbl_total = 0, obj_doc.a_dbl_porcentajeCliente, txt.Text() * 100 / dbl_total)
             End If
             strError &= obj_doc.f_strActualizar(Nothing)
         Next
-
+        lbl_errorSuma.Text &= strError
     End Sub
     Protected Sub s_guardarItemXItem(ByVal p_str As String)
         Dim strError As String = ""
@@ -731,11 +731,11 @@ Partial Class forms_doc_quienPaga
                     obj_doc = New doc_itemDocumento(CInt(lbl_id.Text), 0)
 
                     Dim txt As TextBox = CType(row.FindControl("txt_proveedor" & p_str), TextBox)
-                    obj_doc.a_dbl_porcentajeDistribuidor = txt.Text() * IIf(p_str = "", 1, 100 / dbl_total)
+                    obj_doc.a_dbl_porcentajeDistribuidor = IIf(p_str <> "" And dbl_total = 0, obj_doc.a_dbl_porcentajeDistribuidor, txt.Text() * IIf(p_str = "", 1, 100 / dbl_total))
                     txt = CType(row.FindControl("txt_otro" & p_str), TextBox)
-                    obj_doc.a_dbl_porcentajeFabricante = txt.Text() * IIf(p_str = "", 1, 100 / dbl_total)
+                    obj_doc.a_dbl_porcentajeFabricante = IIf(p_str <> "" And dbl_total = 0, obj_doc.a_dbl_porcentajeFabricante, txt.Text() * IIf(p_str = "", 1, 100 / dbl_total))
                     txt = CType(row.FindControl("txt_cliente" & p_str), TextBox)
-                    obj_doc.a_dbl_porcentajeCliente = txt.Text() * IIf(p_str = "", 1, 100 / dbl_total)
+                    obj_doc.a_dbl_porcentajeCliente = IIf(p_str <> "" And dbl_total = 0, obj_doc.a_dbl_porcentajeCliente, txt.Text() * IIf(p_str = "", 1, 100 / dbl_total))
                     strError &= obj_doc.f_strActualizar(Nothing)
                     s_actualizarHijos(obj_doc)
                 End If
@@ -754,11 +754,11 @@ Partial Class forms_doc_quienPaga
                         strError &= obj_doc.f_strActualizar(Nothing)
                     Else
                         Dim txt As TextBox = CType(row.FindControl("txt_proveedor" & p_str), TextBox)
-                        obj_doc.a_dbl_porcentajeDistribuidor = txt.Text() * 100 / dbl_total
+                        obj_doc.a_dbl_porcentajeDistribuidor = IIf(dbl_total = 0, obj_doc.a_dbl_porcentajeDistribuidor, txt.Text() * 100 / dbl_total)
                         txt = CType(row.FindControl("txt_otro" & p_str), TextBox)
-                        obj_doc.a_dbl_porcentajeFabricante = txt.Text() * 100 / dbl_total
+                        obj_doc.a_dbl_porcentajeFabricante = IIf(dbl_total = 0, obj_doc.a_dbl_porcentajeFabricante, txt.Text() * 100 / dbl_total)
                         txt = CType(row.FindControl("txt_cliente" & p_str), TextBox)
-                        obj_doc.a_dbl_porcentajeCliente = txt.Text() * 100 / dbl_total
+                        obj_doc.a_dbl_porcentajeCliente = IIf(dbl_total = 0, obj_doc.a_dbl_porcentajeCliente, txt.Text() * 100 / dbl_total)
                         strError &= obj_doc.f_strActualizar(Nothing)
                     End If
                 End If
@@ -777,7 +777,8 @@ Partial Class forms_doc_quienPaga
         doc_doc.a_dbl_porcentajeDistribuidor = 0
         doc_doc.a_dbl_porcentajeFabricante = 0
         doc_doc.a_dbl_porcentajeCliente = 0
-        doc_doc.f_strActualizar(Nothing)
+        strError &= doc_doc.f_strActualizar(Nothing)
+        lbl_errorSuma.Text &= strError
 
     End Sub
 
@@ -944,15 +945,15 @@ Partial Class forms_doc_quienPaga
     End Sub
 
     Private Function s_VerificarSumaCentrocosto() As Boolean
-        Dim int_total As Integer
+        Dim dec_total As Decimal
 
         For Each row As GridViewRow In grd_centroCosto.Rows
 
 
             Dim txt_porcentaje As TextBox = CType(row.FindControl("txt_porcentaje"), TextBox)
-            int_total += CInt(txt_porcentaje.Text)
+            dec_total += CDec(txt_porcentaje.Text)
         Next
-        If int_total <> 100 Then
+        If dec_total <> 100 Then
             Return False
 
         Else
@@ -1042,7 +1043,7 @@ Partial Class forms_doc_quienPaga
             obj_item.a_dbl_porcentajeCliente = p_obj_item.a_dbl_porcentajeCliente
             obj_item.a_dbl_porcentajeDistribuidor = p_obj_item.a_dbl_porcentajeDistribuidor
             obj_item.a_dbl_porcentajeFabricante = p_obj_item.a_dbl_porcentajeFabricante
-            obj_item.f_strActualizar(Nothing)
+            lbl_errorSuma.Text &= obj_item.f_strActualizar(Nothing)
             s_actualizarHijos(obj_item)
         Next
 
@@ -1069,9 +1070,9 @@ Partial Class forms_doc_quienPaga
                     For Each dr_hijo As DataRow In dv_hijos.ToTable().Rows
 
 
-                        obj_item.a_dbl_porcentajeCliente = obj_item.a_dbl_porcentajeCliente + FormatCurrency(IIf(CInt(dr_hijo("porcentajeCliente")) > 0, ((dr_hijo("totalPlaneado") * (CInt(dr_hijo("porcentajeCliente")) / 100)) * 100) / obj_item.a_dbl_totalPlaneado, 0), 1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
-                        obj_item.a_dbl_porcentajeDistribuidor = obj_item.a_dbl_porcentajeDistribuidor + FormatCurrency(IIf(CInt(dr_hijo("porcentajeDistribuidor")) > 0, ((dr_hijo("totalPlaneado") * (CInt(dr_hijo("porcentajeDistribuidor")) / 100)) * 100) / obj_item.a_dbl_totalPlaneado, 0), 1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
-                        obj_item.a_dbl_porcentajeFabricante = obj_item.a_dbl_porcentajeFabricante + FormatCurrency(IIf(CInt(dr_hijo("porcentajeFabricante")) > 0, ((dr_hijo("totalPlaneado") * (CInt(dr_hijo("porcentajeFabricante")) / 100)) * 100) / obj_item.a_dbl_totalPlaneado, 0), 1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
+                        obj_item.a_dbl_porcentajeCliente = obj_item.a_dbl_porcentajeCliente + FormatCurrency(IIf(CDbl(dr_hijo("porcentajeCliente")) > 0 And obj_item.a_dbl_totalPlaneado <> 0, ((dr_hijo("totalPlaneado") * (CDbl(dr_hijo("porcentajeCliente")) / 100)) * 100) / obj_item.a_dbl_totalPlaneado, 0), 1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
+                        obj_item.a_dbl_porcentajeDistribuidor = obj_item.a_dbl_porcentajeDistribuidor + FormatCurrency(IIf(CDbl(dr_hijo("porcentajeDistribuidor")) > 0 And obj_item.a_dbl_totalPlaneado <> 0, ((dr_hijo("totalPlaneado") * (CDbl(dr_hijo("porcentajeDistribuidor")) / 100)) * 100) / obj_item.a_dbl_totalPlaneado, 0), 1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
+                        obj_item.a_dbl_porcentajeFabricante = obj_item.a_dbl_porcentajeFabricante + FormatCurrency(IIf(CDbl(dr_hijo("porcentajeFabricante")) > 0 And obj_item.a_dbl_totalPlaneado <> 0, ((dr_hijo("totalPlaneado") * (CDbl(dr_hijo("porcentajeFabricante")) / 100)) * 100) / obj_item.a_dbl_totalPlaneado, 0), 1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
 
                     Next
                 End If
@@ -1091,6 +1092,7 @@ Partial Class forms_doc_quienPaga
 
                 End If
                 str_id = obj_item.f_strActualizar(Nothing)
+                lbl_errorSuma.Text &= str_id
             Next
         End If
     End Sub
@@ -1123,7 +1125,7 @@ Partial Class forms_doc_quienPaga
             dt_items.Rows(dt_items.Rows.Count - 1)("valorCliente") = txt_valor.Text
             txt_valor = CType(row.FindControl("txt_proveedorValor"), TextBox)
             dt_items.Rows(dt_items.Rows.Count - 1)("valorDistribuidor") = txt_valor.Text
-            txt_valor = CType(row.FindControl("txt_otro"), TextBox)
+            txt_valor = CType(row.FindControl("txt_otroValor"), TextBox)
             dt_items.Rows(dt_items.Rows.Count - 1)("valorOtro") = txt_valor.Text
             txt_valor = CType(row.FindControl("txt_total"), TextBox)
             dt_items.Rows(dt_items.Rows.Count - 1)("total") = txt_valor.Text
@@ -1158,7 +1160,7 @@ Partial Class forms_doc_quienPaga
             dt_items.PrimaryKey = New DataColumn() {dt_items.Columns("id_item")}
             For Each dr_item As DataRow In dt_items.Rows
 
-                If Not arr_items.Contains(dr_item("id_itemPadre")) Then
+                If Not arr_items.Contains(dr_item("id_item")) Then
 
                     For Each dr_principal As DataRow In dt_items.Rows
                         If dr_principal("id_item") = dr_item("id_itemPadre") Then
@@ -1168,7 +1170,7 @@ Partial Class forms_doc_quienPaga
                             dt_items.AcceptChanges()
                         End If
                     Next
-                    arr_items.Add(dr_item("id_itemPadre"))
+                    arr_items.Add(dr_item("id_item"))
                 End If
 
 
@@ -1186,7 +1188,7 @@ Partial Class forms_doc_quienPaga
                 txt_valor.Text = dv_Items.ToTable().Rows(0)("valorCliente")
                 txt_valor = CType(row.FindControl("txt_proveedorValor"), TextBox)
                 txt_valor.Text = dv_Items.ToTable().Rows(0)("valorDistribuidor")
-                txt_valor = CType(row.FindControl("txt_otro"), TextBox)
+                txt_valor = CType(row.FindControl("txt_otroValor"), TextBox)
                 txt_valor.Text = dv_Items.ToTable().Rows(0)("valorOtro")
             End If
             dv_Items = Nothing

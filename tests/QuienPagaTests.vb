@@ -98,12 +98,16 @@ Public Class QuienPagaTests
     End Sub
 
     <Fact>
-    Public Sub Un_error_de_la_base_al_agregar_un_centro_se_muestra()
-        Servidor.Reiniciar("create trigger t before insert on [doc_documento.ot_centroCosto] begin select raise(abort, 'sin permiso'); end;")
+    Public Sub Un_error_de_la_base_al_agregar_o_guardar_centros_se_muestra()
+        Servidor.Reiniciar("create trigger t before insert on [doc_documento.ot_centroCosto] begin select raise(abort, 'sin permiso'); end;" &
+                           "create trigger u before update on [doc_documento.ot_centroCosto] begin select raise(abort, 'sin permiso'); end;")
         Dim p As New Pagina("?d=1")
         p.Enviar(Busqueda, Busqueda, "5")
         Assert.Contains("sin permiso", p.Texto("lbl_mensajeCentro"))
         Assert.Equal({"Taller", "Administración"}, Centros(p))
+        p = New Pagina("?d=1")
+        p.Enviar("bti_guardarCentroCosto.", "grd_centroCosto$ctl02$txt_porcentaje", "70", "grd_centroCosto$ctl03$txt_porcentaje", "30")
+        Assert.Contains("sin permiso", p.Texto("lbl_mensajeCentro"))
     End Sub
 
     <Fact>
@@ -126,6 +130,12 @@ Public Class QuienPagaTests
         p = New Pagina("?d=1")
         Assert.Equal("70", p.Campos("grd_centroCosto$ctl02$txt_porcentaje"))
         Assert.Equal("30", p.Campos("grd_centroCosto$ctl03$txt_porcentaje"))
+        ' Con decimales: 33.4 + 33.3 + 33.3 suma 100.
+        Servidor.Reiniciar("update [doc_documento.ot_centroCosto] set active=1 where id=3;")
+        p = New Pagina("?d=1")
+        p.Enviar("bti_guardarCentroCosto.", "grd_centroCosto$ctl02$txt_porcentaje", "33.4", "grd_centroCosto$ctl03$txt_porcentaje", "33.3", "grd_centroCosto$ctl04$txt_porcentaje", "33.3")
+        Assert.Equal("", p.Texto("lbl_errorSuma"))
+        Assert.Equal("33.4|33.3|33.3", Servidor.Consultar("select group_concat(porcentaje, '|') from [doc_documento.ot_centroCosto]"))
     End Sub
 
     <Fact>
@@ -197,6 +207,34 @@ Public Class QuienPagaTests
         ' Repuestos: pastillas (160000 planeado) al cliente y filtro (100000) al otro.
         Assert.Equal({"61.5/0/38.5", "100/0/0", "0/0/100", "0/100/0"}, Enumerable.Range(0, 4).Select(Function(i) Porcentajes(p, i)))
         Assert.Equal("0.0|0.0|0.0|0", Servidor.Consultar("select porcentajeCliente, porcentajeDistribuidor, porcentajeFabricante, distribuyeCentros from [doc_documento.ot] where id=2"))
+        ' Un hijo con decimales cuenta con sus decimales.
+        p.Enviar("bti_guardarPorcentaje.", Pagina.Fila(1) & "txt_cliente", "20.5", Pagina.Fila(1) & "txt_proveedor", "79.5")
+        Assert.Equal("12.6/48.9/38.5", Porcentajes(New Pagina("?d=2"), 0))
+    End Sub
+
+    <Fact>
+    Public Sub Guardar_valores_con_totales_en_cero_conserva_los_porcentajes()
+        Servidor.Reiniciar("update doc_itemDocumento set totalEjecutado=0, totalPlaneado=0 where id in (8, 9, 10);")
+        Dim p As New Pagina("?d=2")
+        p.Enviar("rbl_totales$0", "rbl_totales", "0")
+        p.Enviar("rbl_porcentajeOrValor$1", "rbl_porcentajeOrValor", "1")
+        p.Enviar("bti_guardarPorcentaje.")
+        Assert.Equal("", p.Texto("lbl_errorSuma"))
+        Assert.Equal("0.0|0.0|100.0" & vbLf & "100.0|0.0|0.0", Servidor.Consultar("select porcentajeCliente, porcentajeDistribuidor, porcentajeFabricante from doc_itemDocumento where id in (8, 9)"))
+        Assert.Equal(4, New Pagina("?d=2").Filas())
+    End Sub
+
+    <Fact>
+    Public Sub Un_error_de_la_base_al_guardar_el_reparto_se_muestra()
+        Servidor.Reiniciar("create trigger t before update on doc_itemDocumento begin select raise(abort, 'sin permiso'); end;" &
+                           "create trigger u before update on [doc_documento.ot] begin select raise(abort, 'sin permiso'); end;")
+        Dim p As New Pagina("?d=1")
+        p.Enviar("bti_guardarPorcentaje.")
+        Assert.Contains("sin permiso", p.Texto("lbl_errorSuma"))
+        p = New Pagina("?d=1")
+        p.Enviar("rbl_totales$1", "rbl_totales", "1")
+        p.Enviar("bti_guardarPorcentaje.", Pagina.Fila(0) & "txt_cliente", "100")
+        Assert.Contains("sin permiso", p.Texto("lbl_errorSuma"))
     End Sub
 
     <Fact>
