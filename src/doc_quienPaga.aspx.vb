@@ -81,58 +81,58 @@ Partial Class forms_doc_quienPaga
 
     Protected Sub grd_porcentaje_RowDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.GridViewRowEventArgs) Handles grd_porcentaje.RowDataBound
         If e.Row.RowType = DataControlRowType.DataRow Then
-            Dim txt_proveedor As TextBox = CType(e.Row.FindControl("txt_proveedor"), TextBox)
-            txt_proveedor.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
-            txt_proveedor = CType(e.Row.FindControl("txt_otro"), TextBox)
-            txt_proveedor.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
-            txt_proveedor = CType(e.Row.FindControl("txt_cliente"), TextBox)
-            txt_proveedor.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
+            Dim txt_box As TextBox = CType(e.Row.FindControl("txt_proveedor"), TextBox)
+            txt_box.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
+            txt_box = CType(e.Row.FindControl("txt_otro"), TextBox)
+            txt_box.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
+            txt_box = CType(e.Row.FindControl("txt_cliente"), TextBox)
+            txt_box.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
 
 
-            txt_proveedor = CType(e.Row.FindControl("txt_clienteValor"), TextBox)
-            txt_proveedor.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
-            txt_proveedor = CType(e.Row.FindControl("txt_proveedorValor"), TextBox)
-            txt_proveedor.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
-            txt_proveedor = CType(e.Row.FindControl("txt_otroValor"), TextBox)
-            txt_proveedor.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
+            txt_box = CType(e.Row.FindControl("txt_clienteValor"), TextBox)
+            txt_box.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
+            txt_box = CType(e.Row.FindControl("txt_proveedorValor"), TextBox)
+            txt_box.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
+            txt_box = CType(e.Row.FindControl("txt_otroValor"), TextBox)
+            txt_box.Attributes("onkeypress") = "javascript:return pulsaNumero(event,this.id,false,false,'" & CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator & "');"
 
-            txt_proveedor = CType(e.Row.FindControl("txt_proveedorValor"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_proveedorValor"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
                                         & e.Row.FindControl("txt_proveedorValor").ClientID & "','" & e.Row.FindControl("txt_otroValor").ClientID & "','" _
                                         & e.Row.FindControl("lbl_diferencia").ClientID & "','$', '" & e.Row.FindControl("txt_total").ClientID & "');"
 
-            txt_proveedor = CType(e.Row.FindControl("txt_otroValor"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_otroValor"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
                                         & e.Row.FindControl("txt_proveedorValor").ClientID & "','" & e.Row.FindControl("txt_otroValor").ClientID & "','" _
                                         & e.Row.FindControl("lbl_diferencia").ClientID & "','$', '" & e.Row.FindControl("txt_total").ClientID & "');"
 
-            txt_proveedor = CType(e.Row.FindControl("txt_clienteValor"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_clienteValor"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
                                        & e.Row.FindControl("txt_proveedorValor").ClientID & "','" & e.Row.FindControl("txt_otroValor").ClientID & "','" _
                                        & e.Row.FindControl("lbl_diferencia").ClientID & "','$', '" & e.Row.FindControl("txt_total").ClientID & "');"
 
-            txt_proveedor = CType(e.Row.FindControl("txt_cliente"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_cliente").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_cliente"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_cliente").ClientID & "','" _
                                        & e.Row.FindControl("txt_proveedor").ClientID & "','" & e.Row.FindControl("txt_otro").ClientID & "','" _
                                        & e.Row.FindControl("lbl_diferencia").ClientID & "','%', '" & e.Row.FindControl("txt_total").ClientID & "');"
-            txt_proveedor = CType(e.Row.FindControl("txt_proveedor"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_cliente").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_proveedor"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_cliente").ClientID & "','" _
                                        & e.Row.FindControl("txt_proveedor").ClientID & "','" & e.Row.FindControl("txt_otro").ClientID & "','" _
                                        & e.Row.FindControl("lbl_diferencia").ClientID & "','%', '" & e.Row.FindControl("txt_total").ClientID & "');"
-            txt_proveedor = CType(e.Row.FindControl("txt_otro"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_cliente").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_otro"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:CalcularDifQuienPaga('" & e.Row.FindControl("txt_cliente").ClientID & "','" _
                                        & e.Row.FindControl("txt_proveedor").ClientID & "','" & e.Row.FindControl("txt_otro").ClientID & "','" _
                                        & e.Row.FindControl("lbl_diferencia").ClientID & "','%', '" & e.Row.FindControl("txt_total").ClientID & "');"
-            txt_proveedor = CType(e.Row.FindControl("txt_clienteSalariominimo"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:SalarioMinimo('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_clienteSalariominimo"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:SalarioMinimo('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
                                       & e.Row.FindControl("txt_proveedorValor").ClientID & "','" & e.Row.FindControl("txt_otroValor").ClientID & "','" _
                                       & e.Row.FindControl("lbl_diferencia").ClientID & "','$', '" & e.Row.FindControl("txt_total").ClientID & "','" & txt_salariominimo.ClientID & "','" & e.Row.FindControl("txt_clienteSalariominimo").ClientID & "','cli');"
-            txt_proveedor = CType(e.Row.FindControl("txt_proveedorSalariominimo"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:SalarioMinimo('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_proveedorSalariominimo"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:SalarioMinimo('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
                                       & e.Row.FindControl("txt_proveedorValor").ClientID & "','" & e.Row.FindControl("txt_otroValor").ClientID & "','" _
                                       & e.Row.FindControl("lbl_diferencia").ClientID & "','$', '" & e.Row.FindControl("txt_total").ClientID & "','" & txt_salariominimo.ClientID & "','" & e.Row.FindControl("txt_proveedorSalariominimo").ClientID & "','pro');"
-            txt_proveedor = CType(e.Row.FindControl("txt_otroSalariominimo"), TextBox)
-            txt_proveedor.Attributes("onchange") = "javascript:SalarioMinimo('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
+            txt_box = CType(e.Row.FindControl("txt_otroSalariominimo"), TextBox)
+            txt_box.Attributes("onchange") = "javascript:SalarioMinimo('" & e.Row.FindControl("txt_clienteValor").ClientID & "','" _
                                      & e.Row.FindControl("txt_proveedorValor").ClientID & "','" & e.Row.FindControl("txt_otroValor").ClientID & "','" _
                                      & e.Row.FindControl("lbl_diferencia").ClientID & "','$', '" & e.Row.FindControl("txt_total").ClientID & "','" & txt_salariominimo.ClientID & "','" & e.Row.FindControl("txt_otroSalariominimo").ClientID & "','otr');"
         End If
@@ -144,7 +144,7 @@ Partial Class forms_doc_quienPaga
     End Sub
     Protected Sub bti_guardarCentroCosto_Click(ByVal sender As Object, ByVal e As ImageClickEventArgs) Handles bti_guardarCentroCosto.Click
 
-        If s_VerificarSumaCentrocosto() Then
+        If f_bol_verificarSumaCentrocosto() Then
             lbl_errorSuma.Enabled = False
             lbl_errorSuma.Text = ""
             s_guardarCentroCosto()
@@ -341,26 +341,26 @@ Partial Class forms_doc_quienPaga
             Dim lbl_id As Label = CType(row.FindControl("lbl_id_item"), Label)
             Dim doc_item As New doc_itemDocumento(CInt(lbl_id.Text), -1)
             If (rbl_totales.SelectedIndex <> 1) And doc_item.a_int_id_catalogo = 0 Then
-                Dim txt_cliente As TextBox = CType(row.FindControl("txt_cliente"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_clienteValor"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_clienteSalariominimo"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_proveedor"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_proveedorValor"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_proveedorSalariominimo"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_otro"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_otroValor"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_otroSalariominimo"), TextBox)
-                txt_cliente.Enabled = False
-                txt_cliente = CType(row.FindControl("txt_total"), TextBox)
-                txt_cliente.Enabled = False
+                Dim txt_box As TextBox = CType(row.FindControl("txt_cliente"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_clienteValor"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_clienteSalariominimo"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_proveedor"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_proveedorValor"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_proveedorSalariominimo"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_otro"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_otroValor"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_otroSalariominimo"), TextBox)
+                txt_box.Enabled = False
+                txt_box = CType(row.FindControl("txt_total"), TextBox)
+                txt_box.Enabled = False
 
                 Dim chb_habilitar As CheckBox = CType(row.FindControl("chb_habilitar"), CheckBox)
                 chb_habilitar.Attributes("onclick") = "javascript:s_habilitarTXT('" & chb_habilitar.ClientID & "','" _
@@ -369,8 +369,8 @@ Partial Class forms_doc_quienPaga
             Else
                 Dim chb_habilitar As CheckBox = CType(row.FindControl("chb_habilitar"), CheckBox)
                 chb_habilitar.Visible = False
-                lbl_id = CType(row.FindControl("lbl_espacios"), Label)
-                lbl_id.Text &= f_str_espacios(5)
+                Dim lbl_espacios As Label = CType(row.FindControl("lbl_espacios"), Label)
+                lbl_espacios.Text &= f_str_espacios(5)
             End If
         Next
 
@@ -786,24 +786,24 @@ Partial Class forms_doc_quienPaga
         Dim dbl_total As Double = 0
         If Me.rbl_porcentajeOrValor.SelectedIndex() = 0 Then
             For Each row As GridViewRow In grd_porcentaje.Rows
-                Dim txt_cliente As TextBox
-                Dim txt_proveedor As TextBox
+                Dim txt_porcentaje As TextBox
+                Dim txt_valor As TextBox
                 Dim txt_total = CType(row.FindControl("txt_total"), TextBox)
                 If CDbl(txt_total.Text()) <> 0 Then
-                    txt_cliente = CType(row.FindControl("txt_cliente"), TextBox)
-                    txt_proveedor = CType(row.FindControl("txt_clienteValor"), TextBox)
-                    If Not txt_proveedor Is Nothing And Not txt_cliente Is Nothing Then
-                        txt_proveedor.Text = (CDbl(txt_cliente.Text()) / 100 * CDbl(txt_total.Text())).ToString
+                    txt_porcentaje = CType(row.FindControl("txt_cliente"), TextBox)
+                    txt_valor = CType(row.FindControl("txt_clienteValor"), TextBox)
+                    If Not txt_valor Is Nothing And Not txt_porcentaje Is Nothing Then
+                        txt_valor.Text = (CDbl(txt_porcentaje.Text()) / 100 * CDbl(txt_total.Text())).ToString
                     End If
-                    txt_cliente = CType(row.FindControl("txt_proveedor"), TextBox)
-                    txt_proveedor = CType(row.FindControl("txt_proveedorValor"), TextBox)
-                    If Not txt_proveedor Is Nothing And Not txt_cliente Is Nothing Then
-                        txt_proveedor.Text = (CDbl(txt_cliente.Text()) / 100 * CDbl(txt_total.Text())).ToString
+                    txt_porcentaje = CType(row.FindControl("txt_proveedor"), TextBox)
+                    txt_valor = CType(row.FindControl("txt_proveedorValor"), TextBox)
+                    If Not txt_valor Is Nothing And Not txt_porcentaje Is Nothing Then
+                        txt_valor.Text = (CDbl(txt_porcentaje.Text()) / 100 * CDbl(txt_total.Text())).ToString
                     End If
-                    txt_cliente = CType(row.FindControl("txt_otro"), TextBox)
-                    txt_proveedor = CType(row.FindControl("txt_otroValor"), TextBox)
-                    If Not txt_proveedor Is Nothing And Not txt_cliente Is Nothing Then
-                        txt_proveedor.Text = (CDbl(txt_cliente.Text()) / 100 * CDbl(txt_total.Text())).ToString
+                    txt_porcentaje = CType(row.FindControl("txt_otro"), TextBox)
+                    txt_valor = CType(row.FindControl("txt_otroValor"), TextBox)
+                    If Not txt_valor Is Nothing And Not txt_porcentaje Is Nothing Then
+                        txt_valor.Text = (CDbl(txt_porcentaje.Text()) / 100 * CDbl(txt_total.Text())).ToString
                     End If
                 End If
             Next
@@ -944,7 +944,7 @@ Partial Class forms_doc_quienPaga
         s_inhabilitarCategorias()
     End Sub
 
-    Private Function s_VerificarSumaCentrocosto() As Boolean
+    Private Function f_bol_verificarSumaCentrocosto() As Boolean
         Dim dec_total As Decimal
 
         For Each row As GridViewRow In grd_centroCosto.Rows
@@ -972,9 +972,9 @@ Partial Class forms_doc_quienPaga
     End Sub
 
     Private Sub s_removerCentroCosto(ByVal p_int_idOT_centro As Integer)
-        Dim obj_doc_xx_center = New doc_documento_ot_centroCosto(p_int_idOT_centro, f_int_usuarioActual())
-        obj_doc_xx_center.a_bol_active = False
-        lbl_mensajeCentro.Text = obj_doc_xx_center.f_strActivar(Nothing)
+        Dim obj_doc_ot_centro = New doc_documento_ot_centroCosto(p_int_idOT_centro, f_int_usuarioActual())
+        obj_doc_ot_centro.a_bol_active = False
+        lbl_mensajeCentro.Text = obj_doc_ot_centro.f_strActivar(Nothing)
         s_cargarPagina()
     End Sub
 
@@ -1053,13 +1053,13 @@ Partial Class forms_doc_quienPaga
     Public Sub s_actualizarcategorasPorcentaje()
         Dim str_id As String = ""
         Dim obj_item As doc_itemDocumento = Nothing
-        Dim dr_items As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & a_int_idDocumento, "id_itemdocumento_superior asc", "id,id_itemdocumento_superior,id_catalogo,totalEjecutado,totalPlaneado,porcentajeCliente,porcentajeDistribuidor,porcentajeFabricante", f_str_empresaActual("doc_itemDocumento"))
-        If dr_items.Rows.Count > 0 Then
+        Dim dtt_items As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & a_int_idDocumento, "id_itemdocumento_superior asc", "id,id_itemdocumento_superior,id_catalogo,totalEjecutado,totalPlaneado,porcentajeCliente,porcentajeDistribuidor,porcentajeFabricante", f_str_empresaActual("doc_itemDocumento"))
+        If dtt_items.Rows.Count > 0 Then
 
 
-            For Each dr_item As DataRow In dr_items.Rows
+            For Each dr_item As DataRow In dtt_items.Rows
                 obj_item = New doc_itemDocumento(dr_item("id"), f_int_usuarioActual())
-                Dim dv_hijos As DataView = dr_items.DefaultView
+                Dim dv_hijos As DataView = dtt_items.DefaultView
 
                 dv_hijos.RowStateFilter = DataViewRowState.CurrentRows
                 dv_hijos.RowFilter = "id_itemdocumento_superior='" & obj_item.a_int_id & "'"
@@ -1113,7 +1113,7 @@ Partial Class forms_doc_quienPaga
         arr_items = New ArrayList
         Dim lbl_id As Label = Nothing
         Dim txt_valor As TextBox = Nothing
-        Dim chk_borrar As CheckBox = Nothing
+        Dim chb_habilitar As CheckBox = Nothing
         Dim dbl_total As Double = 0
         For Each row As GridViewRow In grd_porcentaje.Rows
             dt_items.Rows.Add(dt_items.NewRow)
@@ -1129,8 +1129,8 @@ Partial Class forms_doc_quienPaga
             dt_items.Rows(dt_items.Rows.Count - 1)("valorOtro") = txt_valor.Text
             txt_valor = CType(row.FindControl("txt_total"), TextBox)
             dt_items.Rows(dt_items.Rows.Count - 1)("total") = txt_valor.Text
-            chk_borrar = CType(row.FindControl("chb_habilitar"), CheckBox)
-            dt_items.Rows(dt_items.Rows.Count - 1)("seleccionado") = chk_borrar.Checked
+            chb_habilitar = CType(row.FindControl("chb_habilitar"), CheckBox)
+            dt_items.Rows(dt_items.Rows.Count - 1)("seleccionado") = chb_habilitar.Checked
 
         Next
 
