@@ -783,7 +783,6 @@ Partial Class forms_doc_quienPaga
     End Sub
 
     Public Function f_calcularValoresPorcentajeOrValor() As Boolean
-        Dim dbl_total As Double = 0
         If Me.rbl_porcentajeOrValor.SelectedIndex() = 0 Then
             For Each row As GridViewRow In grd_porcentaje.Rows
                 Dim txt_porcentaje As TextBox
@@ -840,7 +839,6 @@ Partial Class forms_doc_quienPaga
     ''' Cambia el valor de cada fila dependiendo si es porcentaje o valor.
     ''' </summary>
     Public Sub s_cambiar_porcentajeOrValor()
-        Dim str_or As String = ""
         If Me.rbl_porcentajeOrValor.SelectedIndex() = 0 Then
             For Each row As GridViewRow In grd_porcentaje.Rows
                 Dim txt_box As TextBox
@@ -1051,7 +1049,6 @@ Partial Class forms_doc_quienPaga
     End Sub
 
     Public Sub s_actualizarcategorasPorcentaje()
-        Dim str_id As String = ""
         Dim obj_item As doc_itemDocumento = Nothing
         Dim dtt_items As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & a_int_idDocumento, "id_itemdocumento_superior asc", "id,id_itemdocumento_superior,id_catalogo,totalEjecutado,totalPlaneado,porcentajeCliente,porcentajeDistribuidor,porcentajeFabricante", f_str_empresaActual("doc_itemDocumento"))
         If dtt_items.Rows.Count > 0 Then
@@ -1091,8 +1088,7 @@ Partial Class forms_doc_quienPaga
                     End If
 
                 End If
-                str_id = obj_item.f_strActualizar(Nothing)
-                lbl_errorSuma.Text &= str_id
+                lbl_errorSuma.Text &= obj_item.f_strActualizar(Nothing)
             Next
         End If
     End Sub
