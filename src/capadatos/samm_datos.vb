@@ -64,11 +64,13 @@ Namespace Global.capadatos.samm_datos
     ''' </summary>
     Public MustInherit Class registro
         Private m_str_tabla As String
+        Private m_dtcV_columnas As DataColumnCollection
         Public a_int_id As Integer
 
         Protected Sub New(ByVal p_str_tabla As String, ByVal p_int_id As Integer)
             m_str_tabla = p_str_tabla
             Dim dtt As DataTable = f_dtt_consultar("select * from [" & m_str_tabla & "] where id=@p0", samm_web.web.f_str_empresaActual(m_str_tabla), p_int_id)
+            m_dtcV_columnas = dtt.Columns
             If dtt.Rows.Count = 0 Then Exit Sub
             For Each dtc As DataColumn In dtt.Columns
                 Dim fld As FieldInfo = f_fld_campo(dtc.ColumnName)
@@ -90,7 +92,7 @@ Namespace Global.capadatos.samm_datos
             Try
                 Dim strV_columnas As New List(Of String)
                 Dim objV_valores As New List(Of Object)
-                For Each dtc As DataColumn In f_dtt_consultar("select * from [" & m_str_tabla & "] where 0=1", p_str_empresa).Columns
+                For Each dtc As DataColumn In m_dtcV_columnas
                     Dim fld As FieldInfo = f_fld_campo(dtc.ColumnName)
                     If fld IsNot Nothing AndAlso fld.Name <> "a_int_id" Then
                         strV_columnas.Add("[" & dtc.ColumnName & "]")
